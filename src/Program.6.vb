@@ -9,7 +9,6 @@ Partial Public Class Program
     Inherits System.Windows.Forms.Form
 
     ' Tworzenie zmiennych programu
-    Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
     Private Sub Czytanie_linii_USB()
 

@@ -3,7 +3,6 @@ Partial Public Class Program
     Inherits System.Windows.Forms.Form
 
 
-    Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
     Private Sub Wpisz_karte_do_urzadzenia()
         ' With Resume Next, a failed database open or a missing record does not stop the write.

@@ -189,7 +189,9 @@ Partial Public Class Program
     ''' Blocks the calling thread for the given milliseconds; on the form's thread, painting and
     ''' Windows Forms timer ticks wait until it returns.
     ''' </summary>
-    Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
+    Private Sub Sleep(ByVal dwMilliseconds As Integer)
+        Thread.Sleep(dwMilliseconds)
+    End Sub
 
     Public Sub New()
         InitializeComponent()
