@@ -45,6 +45,7 @@ Partial Public Class Program
                     End Select
 
                 Next
+                edycjaKarta.Text = Karta
             Case Else
                 edycjaKarta.Text = "FFFFFFFF"
                 edycjaKarta.Refresh()

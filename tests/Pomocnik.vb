@@ -1,0 +1,80 @@
+' Test helpers: a working folder laid out as Start leaves it, and message boxes answered from a
+' Forms timer so that a job that shows one does not hang the run.
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Mono.Data.Sqlite
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Module Pomocnik
+
+    Public Const Baza As String = "C:\Zalvanix\DS30\zalvanix.mdb"
+
+    ' A fresh working folder with the database copied from Wz.mdb, as Start copies it.
+    Public Sub NowyFolder()
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "ds30-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        Directory.SetCurrentDirectory(Folder)
+        Directory.CreateDirectory("C:\Zalvanix")
+        Directory.CreateDirectory("C:\Zalvanix\DS30")
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Wz.mdb"), Baza)
+        string_bazy = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source= C:\Zalvanix\DS30\zalvanix.mdb;Jet OLEDB:Database Password=DB_PASSWORD_PLACEHOLDER"
+        Autonumer = "99999"
+    End Sub
+
+    Public Function Zapytaj(ByVal Sql As String, ParamArray Wartosci() As Object) As List(Of Object())
+        Dim Wynik As New List(Of Object())
+        Using Polaczenie As New SqliteConnection("Data Source=" & Path.GetFullPath(Baza))
+            Polaczenie.Open()
+            Using Polecenie As New SqliteCommand(Sql, Polaczenie)
+                For i As Integer = 0 To Wartosci.Length - 1
+                    Polecenie.Parameters.AddWithValue("@" & i, Wartosci(i))
+                Next
+                Using Czytnik = Polecenie.ExecuteReader()
+                    While Czytnik.Read()
+                        Dim Wiersz(Czytnik.FieldCount - 1) As Object
+                        Czytnik.GetValues(Wiersz)
+                        Wynik.Add(Wiersz)
+                    End While
+                End Using
+            End Using
+        End Using
+        Return Wynik
+    End Function
+
+    Public Sub DodajOsobe(ByVal Nazwisko As String, ByVal Karta As String)
+        Zapytaj("INSERT INTO zaloga (Nazwisko, NumKarty) VALUES (@0, @1)", Nazwisko, Karta)
+    End Sub
+
+    ' Runs the job; every message box it shows is read and answered (Yes where it asks).
+    Public Function Komunikaty(ByVal Praca As Action, Optional ByVal Odpowiedz As DialogResult = DialogResult.Yes) As List(Of String)
+        Dim Teksty As New List(Of String)
+        Dim Zegar As New Timer With {.Interval = 50}
+        AddHandler Zegar.Tick, Sub()
+                                   For Each Okno As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If Okno.GetType().Name = "MessageBoxForm" Then
+                                           Teksty.Add(CStr(Okno.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Okno)))
+                                           Okno.DialogResult = If(Okno.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Okno).ToString() = "OK", DialogResult.OK, Odpowiedz)
+                                       End If
+                                   Next
+                               End Sub
+        Zegar.Start()
+        Try
+            Praca()
+        Finally
+            Zegar.Stop()
+            Zegar.Dispose()
+        End Try
+        Return Teksty
+    End Function
+
+    Public Sub Wywolaj(ByVal Obiekt As Object, ByVal Nazwa As String)
+        Obiekt.GetType().GetMethod(Nazwa, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Obiekt, If(Obiekt.GetType().GetMethod(Nazwa, BindingFlags.NonPublic Or BindingFlags.Instance).GetParameters().Length = 0, Nothing, New Object() {Obiekt, EventArgs.Empty}))
+    End Sub
+
+    Public Function Pole(ByVal Obiekt As Object, ByVal Nazwa As String) As Object
+        Return Obiekt.GetType().GetField(Nazwa, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Obiekt)
+    End Function
+
+End Module
