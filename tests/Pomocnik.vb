@@ -1,6 +1,9 @@
-' Test helpers: a working folder laid out as Start leaves it, and message boxes answered from a
-' Forms timer so that a job that shows one does not hang the run.
+' Test helpers: a working folder laid out as Start leaves it, message boxes answered from a
+' Forms timer so that a job that shows one does not hang the run, and the stand-in reader and
+' controller linked to /dev/ttyUSB0 and /dev/ttyUSB1 as ./ds30 start links them.
+Imports System.Diagnostics
 Imports System.IO
+Imports System.IO.Ports
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Mono.Data.Sqlite
@@ -75,6 +78,57 @@ Module Pomocnik
 
     Public Function Pole(ByVal Obiekt As Object, ByVal Nazwa As String) As Object
         Return Obiekt.GetType().GetField(Nazwa, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Obiekt)
+    End Function
+
+    Private ReadOnly Procesy As New List(Of Process)
+    Private ReadOnly Linki As New List(Of String)
+
+    ' Urzadzenie: czytnik or kontroler; Plik: the card on the reader, or the controller's door.
+    Public Sub Podlacz(ByVal Urzadzenie As String, ByVal Port As String, ByVal Plik As String)
+        Dim Koniec As String = Path.Combine(Path.GetTempPath(), "ds30-" & Urzadzenie)
+        Linki.AddRange({Port, Koniec})
+        File.Delete(Port)
+        File.Delete(Koniec)
+        Procesy.Add(Process.Start("socat", "pty,link=" & Port & ",raw,echo=0 pty,link=" & Koniec & ",raw,echo=0"))
+        Do Until File.Exists(Port) And File.Exists(Koniec)
+            Threading.Thread.Sleep(20)
+        Loop
+        Dim Info As New ProcessStartInfo("mono", String.Join(" ", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Urzadzenia.exe"), Urzadzenie, Koniec, Plik))
+        Info.UseShellExecute = False
+        Info.RedirectStandardOutput = True
+        Procesy.Add(Process.Start(Info))
+        Procesy.Last().StandardOutput.ReadLine()
+    End Sub
+
+    Public Sub Odlacz()
+        For Each Proces As Process In Enumerable.Reverse(Procesy)
+            If Not Proces.HasExited Then Proces.Kill()
+            Proces.WaitForExit()
+        Next
+        Procesy.Clear()
+        For Each Link As String In Linki
+            File.Delete(Link)
+        Next
+    End Sub
+
+    ' One frame sent to the controller from outside the program; its 16-byte answer.
+    Public Function Ramka(ByVal Polecenie As Byte, ByVal Dane As Byte(), ByVal Adres As Integer) As Byte()
+        Dim Wysylam As New List(Of Byte) From {&HEB, &HBB, Polecenie, 0}
+        Wysylam.AddRange(Dane)
+        Wysylam.AddRange(New Byte(8 - Dane.Length) {})
+        Wysylam.Add(CByte(Adres \ 256))
+        Wysylam.Add(CByte(Adres Mod 256))
+        Wysylam.Add(CByte(Wysylam.Sum(Function(b) CInt(b)) Mod 256))
+        Dim Odpowiedz(15) As Byte
+        Using Port As New SerialPort("/dev/ttyUSB1")
+            Port.Open()
+            Port.Write(Wysylam.ToArray(), 0, 16)
+            Port.ReadTimeout = 2000
+            For i As Integer = 0 To 15
+                Odpowiedz(i) = CByte(Port.ReadByte())
+            Next
+        End Using
+        Return Odpowiedz
     End Function
 
 End Module

@@ -1,0 +1,91 @@
+Imports System.IO
+
+' Finding the reader, reading a card, connecting to the controller and setting its clock, with the
+' stand-ins on serial links.
+Public Class UrzadzeniaTesty
+    Implements IDisposable
+
+    Private Okno As Program
+    Private ReadOnly PlikKarty As String
+
+    Public Sub New()
+        NowyFolder()
+        PlikKarty = Path.GetFullPath("karta.txt")
+        SaveSetting(My.Application.Info.Title, "Properties", "PortUSB", "")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Okno IsNot Nothing Then Okno.Close()
+        Odlacz()
+    End Sub
+
+    Private Sub Otworz(ByVal Czytnik As Boolean, ByVal Kontroler As Boolean)
+        If Czytnik Then Podlacz("czytnik", "/dev/ttyUSB0", PlikKarty)
+        If Kontroler Then Podlacz("kontroler", "/dev/ttyUSB1", Path.GetFullPath("drzwi.txt"))
+        Okno = New Program
+        Okno.Show()
+    End Sub
+
+    ' The computer's clock as the controller shows it, now or a few seconds ago.
+    Private Function Zegar(ByVal Przed As String, ByVal Format As String) As String()
+        Return {Przed & Now.ToString(Format), Przed & Now.AddSeconds(-10).ToString(Format)}
+    End Function
+
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub Otwarcie_znajduje_czytnik(ByVal Czytnik As Boolean)
+        Otworz(Czytnik, False)
+        Assert.Equal(Czytnik, Okno.Klawisz_Czytaj.Enabled)
+    End Sub
+
+    <Theory>
+    <InlineData("12345678", "12345678")>
+    <InlineData("", "")>
+    Public Sub Czytaj_wpisuje_karte_z_czytnika(ByVal NaCzytniku As String, ByVal Karta As String)
+        File.WriteAllText(PlikKarty, NaCzytniku)
+        Otworz(True, False)
+        Okno.Klawisz_Czytaj.PerformClick()
+        Assert.Equal(Karta, Okno.edycjaKarta.Text)
+    End Sub
+
+    <Fact>
+    Public Sub Polacz_znajduje_kontroler_i_pokazuje_jego_zegar()
+        Otworz(True, True)
+        Assert.Empty(Komunikaty(AddressOf Okno.Klawisz_Polacz.PerformClick))
+        Assert.Equal("/dev/ttyUSB1", GetSetting(My.Application.Info.Title, "Properties", "PortUSB", ""))
+        Okno.Klawisz_Polacz.PerformClick()
+        Assert.Equal({"0", "USB", "1", "C6"}, Zapytaj("SELECT Num, Transmisja, Status, Typ FROM gate").Single())
+        Assert.Contains(Okno.Typ_Urzadzenia.Text, Zegar("DS-200   ", "dd-MM-yyyy   HH:mm"))
+        Assert.True(Okno.Klawisz_Czytaj_zdarzenia.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Polacz_bez_kontrolera()
+        Otworz(True, False)
+        Assert.Equal({"Urządzenie nie jest podłączone do komputera"}, Komunikaty(AddressOf Okno.Klawisz_Polacz.PerformClick))
+        Assert.Equal("", GetSetting(My.Application.Info.Title, "Properties", "PortUSB", "x"))
+    End Sub
+
+    <Fact>
+    Public Sub Ustaw_czas_ustawia_zegar_kontrolera()
+        Otworz(False, True)
+        Okno.Klawisz_Polacz.PerformClick()
+        Okno.Klawisz_Polacz.PerformClick()
+        Ramka(&HAA, {&H20, &H1, &H1, &H12, &H0}, 0)
+        Okno.Klawisz_Ustaw_czas.PerformClick()
+        Assert.Contains(BitConverter.ToString(Ramka(&HAF, {}, 0), 5, 5), Zegar("", "yy-MM-dd-HH-mm"))
+        Assert.Contains(Okno.Typ_Urzadzenia.Text, Zegar("DS-200   ", "dd-MM-yyyy   HH:mm"))
+    End Sub
+
+    <Fact>
+    Public Sub Koniec_zapisuje_porty_i_zamyka()
+        Otworz(False, True)
+        Okno.Klawisz_Polacz.PerformClick()
+        SaveSetting(My.Application.Info.Title, "Properties", "PortUSB", "")
+        Okno.Klawisz_Koniec.PerformClick()
+        Assert.Equal("/dev/ttyUSB1", GetSetting(My.Application.Info.Title, "Properties", "PortUSB", ""))
+        Assert.False(Okno.Visible)
+    End Sub
+
+End Class
