@@ -13,13 +13,14 @@ Public Class KontrolerTesty
         DodajOsobe("Kowalski", "1234ABCD")
         Podlacz("kontroler", "/dev/ttyUSB1", Path.GetFullPath("drzwi.txt"))
         SaveSetting(My.Application.Info.Title, "Properties", "PortUSB", "/dev/ttyUSB1")
-        Okno = New Program
+        Okno = My.Forms.Program
         Okno.Show()
         Okno.Klawisz_Polacz.PerformClick()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Okno.Close()
+        My.Forms.Program = Nothing
         Odlacz()
     End Sub
 

@@ -16,13 +16,14 @@ Public Class UrzadzeniaTesty
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Okno IsNot Nothing Then Okno.Close()
+        My.Forms.Program = Nothing
         Odlacz()
     End Sub
 
     Private Sub Otworz(ByVal Czytnik As Boolean, ByVal Kontroler As Boolean)
         If Czytnik Then Podlacz("czytnik", "/dev/ttyUSB0", PlikKarty)
         If Kontroler Then Podlacz("kontroler", "/dev/ttyUSB1", Path.GetFullPath("drzwi.txt"))
-        Okno = New Program
+        Okno = My.Forms.Program
         Okno.Show()
     End Sub
 

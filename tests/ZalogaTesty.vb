@@ -10,12 +10,13 @@ Public Class ZalogaTesty
         NowyFolder()
         DodajOsobe("Nowak", "0000AAAA")
         DodajOsobe("Kowalski", "1234ABCD")
-        Okno = New Program
+        Okno = My.Forms.Program
         Okno.Show()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Okno.Close()
+        My.Forms.Program = Nothing
     End Sub
 
     Private Function Tabela() As List(Of String)
