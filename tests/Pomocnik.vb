@@ -83,8 +83,8 @@ Module Pomocnik
     Private ReadOnly Procesy As New List(Of Process)
     Private ReadOnly Linki As New List(Of String)
 
-    ' Urzadzenie: czytnik or kontroler; Plik: the card on the reader, or the controller's door.
-    Public Sub Podlacz(ByVal Urzadzenie As String, ByVal Port As String, ByVal Plik As String)
+    ' A socat link from Port to the device end it returns.
+    Private Function Lacze(ByVal Urzadzenie As String, ByVal Port As String) As String
         Dim Koniec As String = Path.Combine(Path.GetTempPath(), "ds30-" & Urzadzenie)
         Linki.AddRange({Port, Koniec})
         File.Delete(Port)
@@ -93,12 +93,54 @@ Module Pomocnik
         Do Until File.Exists(Port) And File.Exists(Koniec)
             Threading.Thread.Sleep(20)
         Loop
+        Return Koniec
+    End Function
+
+    ' Urzadzenie: czytnik or kontroler; Plik: the card on the reader, or the controller's door.
+    Public Sub Podlacz(ByVal Urzadzenie As String, ByVal Port As String, ByVal Plik As String)
+        Dim Koniec As String = Lacze(Urzadzenie, Port)
         Dim Info As New ProcessStartInfo("mono", String.Join(" ", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Urzadzenia.exe"), Urzadzenie, Koniec, Plik))
         Info.UseShellExecute = False
         Info.RedirectStandardOutput = True
         Procesy.Add(Process.Start(Info))
         Procesy.Last().StandardOutput.ReadLine()
     End Sub
+
+    ' A controller of the test's own, for answers the stand-in never gives: each frame it is sent
+    ' is answered with what Odpowiedz returns for it, or not at all for Nothing.
+    Public Sub Podlacz(ByVal Port As String, ByVal Odpowiedz As Func(Of Byte(), Byte()))
+        Dim Strumien As New FileStream(Lacze("wlasny", Port), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+        Dim Watek As New Threading.Thread(
+            Sub()
+                Dim Bufor As New List(Of Byte)
+                Try
+                    Do
+                        Bufor.Add(CByte(Strumien.ReadByte()))
+                        If Bufor.Count = 16 Then
+                            If Bufor(0) = &HEB And Bufor(1) = &HBB And Bufor.Take(15).Sum(Function(b) CInt(b)) Mod 256 = Bufor(15) Then
+                                Dim Wynik As Byte() = Odpowiedz(Bufor.ToArray())
+                                If Wynik IsNot Nothing Then Strumien.Write(Wynik, 0, 16)
+                                Bufor.Clear()
+                            Else
+                                Bufor.RemoveAt(0)
+                            End If
+                        End If
+                    Loop
+                Catch
+                    ' The link is gone.
+                End Try
+            End Sub)
+        Watek.IsBackground = True
+        Watek.Start()
+    End Sub
+
+    ' A controller's answer: the bytes given, zeros, and the sum of the first fifteen mod 256.
+    Public Function Odpowiedz(ParamArray Bajty() As Byte) As Byte()
+        Dim Wynik(15) As Byte
+        Array.Copy(Bajty, Wynik, Bajty.Length)
+        Wynik(15) = CByte(Wynik.Take(15).Sum(Function(b) CInt(b)) Mod 256)
+        Return Wynik
+    End Function
 
     Public Sub Odlacz()
         For Each Proces As Process In Enumerable.Reverse(Procesy)

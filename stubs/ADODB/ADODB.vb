@@ -115,8 +115,10 @@ Namespace ADODB
             Otwarty = False
         End Sub
 
+        ' Fails, as ADO does, when the recordset is not open.
         Public ReadOnly Property RecordCount As Integer
             Get
+                If Not Otwarty Then Throw New InvalidOperationException("Obiekt jest zamknięty")
                 Return Wiersze.Count
             End Get
         End Property
