@@ -104,10 +104,10 @@ Partial Public Class Program
         Od1A = "XX"
         Od2A = "XX"
         Test_linii_USB()
-        ' Only an EB reply with C2 or C6 goes on. Anything else triggers a port search and skips
-        ' the status update.
-        If (Od1A = "EB" And Od2A = "C2") Then
-            ' nie poprawne dane - brak urządzenia
+        ' Only an EB reply with C0 or C6 goes on. Anything else, C2 (no device) included, triggers
+        ' a port search and skips the status update.
+        If (Od1A = "EB" And Od2A = "C0") Then
+            ' DS-2400
         ElseIf Od1A = "EB" And Od2A = "C6" Then
             ' można czytać
         Else

@@ -370,15 +370,16 @@ Partial Public Class Program
             Od1A = Dec_Hex(Od1)
             Od2A = Dec_Hex(Od2)
 
-            ' A reply whose second byte is C6 or C2 ends the scan on this port.
+            ' A reply whose second byte is C6, C0 or C2 ends the scan on this port.
             If Od1A = "EB" And Od2A = "C6" Then Exit For
+            If Od1A = "EB" And Od2A = "C0" Then Exit For
             If Od1A = "EB" And Od2A = "C2" Then Exit For
 
         Next
         Tasma.Value = 0
-        ' If the scan ended without a match, cboPort.Text is still the last port tried. The saved
-        ' port is used again later, and an empty string is saved when no device answered.
-        If Od1A = "EB" And Od2A <> "0" Then
+        ' Only a port that ended the scan is saved, not the last port tried. The saved port is
+        ' used again later, and an empty string is saved when no device answered.
+        If Od1A = "EB" And (Od2A = "C6" Or Od2A = "C0" Or Od2A = "C2") Then
             PortUSB = cboPort.Text
             Call SaveSetting(My.Application.Info.Title, "Properties", "PortUSB", PortUSB)
 

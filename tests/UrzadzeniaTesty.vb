@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 
 ' Finding the reader, reading a card, connecting to the controller and setting its clock, with the
 ' stand-ins on serial links.
@@ -61,8 +62,25 @@ Public Class UrzadzeniaTesty
         Assert.True(Okno.Klawisz_Czytaj_zdarzenia.Enabled)
     End Sub
 
-    <Fact>
-    Public Sub Polacz_bez_kontrolera()
+    ' A DS-2400 (C0) connects as the DS-200 does; a C2 answer (no device on the line) does not.
+    <Theory>
+    <InlineData(&HC0, "DS-2400   16-12-2026   10:30", "1")>
+    <InlineData(&HC2, "", Nothing)>
+    Public Sub Polacz_wedlug_typu_urzadzenia(ByVal Typ As Integer, ByVal Tekst As String, ByVal Status As String)
+        SaveSetting(My.Application.Info.Title, "Properties", "PortUSB", "/dev/ttyUSB1")
+        Podlacz("/dev/ttyUSB1", Function(Ramka) Odpowiedz(&HEB, CByte(Typ), Ramka(2), 0, 0, &H26, &H12, &H16, &H10, &H30))
+        Otworz(False, False)
+        Assert.Empty(Komunikaty(AddressOf Okno.Klawisz_Polacz.PerformClick))
+        Assert.Equal(Tekst, Okno.Typ_Urzadzenia.Text)
+        Assert.Equal(If(Status, CObj(DBNull.Value)), Zapytaj("SELECT Status FROM gate").Single()(0))
+    End Sub
+
+    ' No controller, or on the last port a device of a type that is no controller's.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub Polacz_bez_kontrolera(ByVal InneUrzadzenie As Boolean)
+        If InneUrzadzenie Then Podlacz("/dev/ttyUSB1", Function(Ramka) Odpowiedz(&HEB, &HC1, Ramka(2)))
         Otworz(True, False)
         Assert.Equal({"Urządzenie nie jest podłączone do komputera"}, Komunikaty(AddressOf Okno.Klawisz_Polacz.PerformClick))
         Assert.Equal("", GetSetting(My.Application.Info.Title, "Properties", "PortUSB", "x"))
