@@ -215,11 +215,13 @@ UST:
         b = System.Text.Encoding.Default.GetBytes(Chr(S1) & Chr(S2) & Chr(S3) & Chr(S4) & Chr(S5) & Chr(S6) & Chr(S7) & Chr(S8) & Chr(S9) & Chr(S10) & Chr(S11) & Chr(S12) & Chr(S13) & Chr(S14) & Chr(S15) & Chr(S16))
         'przeslanie wartosci 
         SerialPort1.Write(b, 0, b.Length)
-        ' Timer counts seconds, so the loop condition is a seconds-based timeout.
+        ' Timer counts seconds since midnight, so the loop condition is a seconds-based timeout;
+        ' when Timer starts again from 0 at midnight, the start moves back a day with it.
         CzasStart = Timer
         ' The reply is awaited for at most 5 seconds; if none arrives, Od1–Od3 keep the "0" set at
         ' the start.
         Do While CzasStart + 5 > Timer
+            If Timer < CzasStart - 1 Then CzasStart = CzasStart - 86400
             ' Nothing is read until a full 16-byte frame is buffered. If the first byte is not EB,
             ' only that byte is discarded and the next pass tries again, so the reader
             ' resynchronises on EB.
@@ -286,6 +288,7 @@ UST:
         CzasStart = Timer
         ' The reply is awaited for at most 3 seconds before the port is closed.
         Do While CzasStart + 3 > Timer
+            If Timer < CzasStart - 1 Then CzasStart = CzasStart - 86400
             If SerialPort1.BytesToRead >= 16 Then
                 Od1 = SerialPort1.ReadByte
                 If Dec_Hex(Od1) = "EB" Then

@@ -62,9 +62,11 @@ Partial Public Class Program
         SerialPort1.Write(data, 0, data.Length)
 
         ' Timer counts seconds since midnight. Storing it in an Integer rounds away the fraction,
-        ' so the wait can run up to half a second shorter or longer than three seconds.
+        ' so the wait can run up to half a second shorter or longer than three seconds. When Timer
+        ' starts again from 0 at midnight, the start moves back a day with it.
         CzasStart = Timer
         Do While CzasStart + 3 > Timer
+            If Timer < CzasStart - 1 Then CzasStart = CzasStart - 86400
             ' Nothing is read until 16 bytes are buffered. A first byte that fails the "EB" test
             ' is consumed and dropped, so the next pass starts one byte later.
             If SerialPort1.BytesToRead >= 16 Then
@@ -158,6 +160,7 @@ Partial Public Class Program
 
         CzasStart = Timer
         Do While CzasStart + 3 > Timer
+            If Timer < CzasStart - 1 Then CzasStart = CzasStart - 86400
             If SerialPort1.BytesToRead >= 16 Then
                 Od1 = SerialPort1.ReadByte
                 If Dec_Hex(Od1) = "EB" Then
@@ -244,6 +247,7 @@ Partial Public Class Program
 
         CzasStart = Timer
         Do While CzasStart + 2 > Timer
+            If Timer < CzasStart - 1 Then CzasStart = CzasStart - 86400
             If SerialPort1.BytesToRead >= 16 Then
                 Od1 = SerialPort1.ReadByte
                 If Dec_Hex(Od1) = "EB" Then

@@ -47,12 +47,16 @@ Partial Public Class Program
             ' The 16th byte is the sum of the first 15, mod 256. Example: with command 177,
             ' address 0 and record address 0, the sum is 235+187+177 = 599, which gives 87.
             S16 = (S1 + S2 + S3 + S4 + S5 + S6 + S7 + S8 + S9 + S10 + S11 + S12 + S13 + S14 + S15) Mod 256
+            ' Cleared so that a record that gets no reply does not repeat the previous one.
+            Od4 = 0 : Od5 = 0 : Od6 = 0 : Od7 = 0
             SerialPort1.PortName = PortUSB
             SerialPort1.Open()
             wysylanie = System.Text.Encoding.Default.GetBytes(Chr(S1) + Chr(S2) + Chr(S3) + Chr(S4) + Chr(S5) + Chr(S6) + Chr(S7) + Chr(S8) + Chr(S9) + Chr(S10) + Chr(S11) + Chr(S12) + Chr(S13) + Chr(S14) + Chr(S15) + Chr(S16))
             SerialPort1.Write(wysylanie, 0, wysylanie.Length)
             CzasStart = Timer
             Do While CzasStart + 3 > Timer
+                ' Timer starts again from 0 at midnight, and the start moves back a day with it.
+                If Timer < CzasStart - 1 Then CzasStart = CzasStart - 86400
 
                 ' Nothing is read until a whole 16-byte frame is buffered. A first byte other than
                 ' EB is dropped, and the wait goes on.
@@ -80,6 +84,8 @@ Partial Public Class Program
 
 
                         CRC = (Od1 + Od2 + Od3 + Od4 + Od5 + Od6 + Od7 + Od8 + Od9 + Od10 + Od11 + Od12 + Od13 + Od14 + Od15) Mod 256
+                        ' A record whose last byte is not that sum is not read.
+                        If CRC <> Od16 Then Od4 = 0 : Od5 = 0 : Od6 = 0 : Od7 = 0
                         Exit Do
 
                     End If
@@ -96,7 +102,8 @@ Partial Public Class Program
 
 
             ' This joins the decimal values of bytes 4–7 as text, so "0000" comes only when all
-            ' four are zero. That is taken as the end of the stored records.
+            ' four are zero. That is taken as the end of the stored records, and so is a record that
+            ' got no reply or a wrong sum.
             If Od4 & Od5 & Od6 & Od7 = "0000" Then Exit Do
 
             Od1A = Dec_Hex(Od1)
@@ -328,6 +335,7 @@ Partial Public Class Program
                 CzasStart = Timer
                 ' Each port gets one second to answer before the next is tried.
                 Do While CzasStart + 1 > Timer
+                    If Timer < CzasStart - 1 Then CzasStart = CzasStart - 86400
 
                     If SerialPort1.BytesToRead >= 16 Then
 

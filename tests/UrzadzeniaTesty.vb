@@ -97,6 +97,26 @@ Public Class UrzadzeniaTesty
         Assert.Contains(Okno.Typ_Urzadzenia.Text, Zegar("DS-200   ", "dd-MM-yyyy   HH:mm"))
     End Sub
 
+    ' The controller holds two events but answers only the first record: it is logged once, and
+    ' the events are cleared only if the user says so.
+    <Fact>
+    Public Sub Czytaj_zdarzenia_bez_odpowiedzi_na_rekord()
+        Dim Skasowane As Boolean = False
+        SaveSetting(My.Application.Info.Title, "Properties", "PortUSB", "/dev/ttyUSB1")
+        Podlacz("/dev/ttyUSB1", Function(Ramka)
+                                    If Ramka(2) = &HA1 Then Skasowane = True
+                                    If Ramka(2) <> &HB1 Then Return Odpowiedz(&HEB, &HC6, Ramka(2), 16, 0, &H26, &H11, &H16, &H10, &H30)
+                                    If Ramka(14) = 0 Then Return Odpowiedz(&HEB, &HC6, &HB1, &H12, &H34, &HAB, &HCD, &H26, &H11, &H16, &H10, &H30)
+                                    If Ramka(14) = 8 Then Return Nothing
+                                    Return Odpowiedz(&HEB, &HC6, &HB1)
+                                End Function)
+        Otworz(False, False)
+        Okno.Klawisz_Polacz.PerformClick()
+        Assert.Equal({"Nie zostały odczytane wszystkie rekordy. Czy mimo to skasować dane?"}, Komunikaty(AddressOf Okno.Klawisz_Czytaj_zdarzenia.PerformClick, DialogResult.No))
+        Assert.Equal({"1234ABCD  2026-11-16  10:30"}, File.ReadAllLines("C:\Zalvanix\DS30\" & Now.ToString("yyyyMMdd") & ".txt"))
+        Assert.False(Skasowane)
+    End Sub
+
     <Fact>
     Public Sub Koniec_zapisuje_porty_i_zamyka()
         Otworz(False, True)
