@@ -318,9 +318,10 @@ Zamknij_polaczenie:
 
         Do
             Application.DoEvents()
-            If Koniec = "tak" Then Exit Sub
+            If Koniec = "tak" Then conn.Close() : Exit Sub
 
             SQL = "SELECT * FROM zaloga WHERE [Lp] LIKE '" & Autonumer & "'"
+            Err.Clear()
             Dim rs2 As ADODB.Recordset
             rs2 = New ADODB.Recordset()
             rs2.ActiveConnection = conn
@@ -337,11 +338,15 @@ Zamknij_polaczenie:
                 Autonumer = "99999"
             End If
             rs2.Close()
+            ' A failed query would fall into the found branch above, so it ends the run as failed.
+            If Err.Number <> 0 Then Autonumer = "99999" : Impuls_LED = "nie"
 
             If Autonumer <> "99999" Then
                 AdrLO = ((Autonumer - 1) Mod 256)   ' zaokr w doł
                 AdrHI = (Autonumer - 1) \ 256 ' zaokr w doł
                 If TransmBR = "USB" Then Wpisz_na_adresie_USB()
+                ' The controller answers with the card and permissions it stored.
+                If Od4A + Od5A + Od6A + Od7A <> Karta Or Od8A + Od9A + Od10A + Od11A <> Uprawnienia Then Impuls_LED = "nie"
                 Autonumer = Autonumer + 1
             Else
                 Exit Do

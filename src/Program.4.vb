@@ -6,7 +6,7 @@ Partial Public Class Program
 
     Private Sub Klawisz_Zapisz_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Klawisz_Zapisz.Click
         ' Every failing step, such as opening the database, is skipped and execution continues
-        ' with the next line.
+        ' with the next line; a failed save is reported below.
         On Error Resume Next
         If TabelaZa.Enabled = False Then TabelaZa.Enabled = True
         Dim Rob1 As String
@@ -89,6 +89,7 @@ Partial Public Class Program
 
         End If
         '--------------------------------------------------------------------------------------------------------
+        Err.Clear()
         If Jaka_czynnosc = "nowa" Then
             Dim conn As Connection
             Dim rst As Recordset
@@ -129,6 +130,8 @@ Partial Public Class Program
             conn.Close()
 
         End If
+        ' A save that failed leaves the form in edit mode, so it can be tried again or cancelled.
+        If Err.Number <> 0 Then MsgBox("Dane nie zostały zapisane", MsgBoxStyle.Critical, "Zalvanix") : Exit Sub
         Karta = edycjaKarta.Text
         Klawisz_Edycja.Enabled = True
 

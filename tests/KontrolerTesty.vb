@@ -55,6 +55,26 @@ Public Class KontrolerTesty
         Assert.Equal({"7F0024FF", "7F0024FF"}, Zapytaj("SELECT L0 FROM zaloga ORDER BY Lp").Select(Function(w) w(0)))
     End Sub
 
+    ' With the controller gone, or the database, the run ends and says it failed.
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub Wpisz_karty_zglasza_blad(ByVal BezBazy As Boolean)
+        If BezBazy Then File.Delete(Baza) Else Odlacz()
+        Assert.Equal({"Błąd wpisywania - proszę sprawdzić czy urządzenie jest podłączone"}, Komunikaty(AddressOf Okno.Klawisz_Wpisz_karty.PerformClick))
+    End Sub
+
+    ' Run on a clock that reaches midnight while the run waits for the controller's answer.
+    <Fact, Trait("Zegar", "polnoc")>
+    Public Sub Wpisz_karty_o_polnocy()
+        Odlacz()
+        Assert.InRange(Timer, 80000, 86397)
+        Do While Timer < 86398
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.Equal({"Błąd wpisywania - proszę sprawdzić czy urządzenie jest podłączone"}, Komunikaty(AddressOf Okno.Klawisz_Wpisz_karty.PerformClick))
+    End Sub
+
     <Fact>
     Public Sub Czytaj_zdarzenia_zapisuje_je_i_kasuje_w_kontrolerze()
         Do While Now.Second > 50

@@ -79,6 +79,15 @@ Public Class ZalogaTesty
     End Sub
 
     <Fact>
+    Public Sub Edycja_bez_bazy_nie_konczy_edycji()
+        Wskaz(0)
+        Okno.Klawisz_Edycja.PerformClick()
+        IO.File.Delete(Baza)
+        Assert.Equal({"Dane nie zostały zapisane"}, Zapisz("Nowak-Kowalska", "0000BBBB"))
+        Assert.True(Okno.Klawisz_Zapisz.Enabled)
+    End Sub
+
+    <Fact>
     Public Sub Edycja_bez_wskazania_osoby()
         Assert.Equal({"Proszę wskazać osobę"}, Komunikaty(AddressOf Okno.Klawisz_Edycja.PerformClick))
         Assert.False(Okno.Klawisz_Zapisz.Enabled)
