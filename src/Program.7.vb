@@ -5,8 +5,8 @@ Partial Public Class Program
 
 
     Private Sub Wpisz_karte_do_urzadzenia()
-        ' With Resume Next, a failed database open or a missing record does not stop the write.
-        ' The final check below still decides which message is shown.
+        ' With Resume Next, a failing step is skipped. A failed database open or a missing record
+        ' stops the write with the failure message; otherwise the final check below decides.
         On Error Resume Next
 
         ' Only records numbered 1..32000 are written. Anything else, including 0 when no row is
@@ -40,6 +40,7 @@ Partial Public Class Program
 
         str = "SELECT * FROM zaloga WHERE [Lp] LIKE '" + Replace(Autonumer, "'", "''") + "' ORDER BY Lp"
 
+        Err.Clear()
         cn = New Connection
         cn.Open(string_bazy)
 
@@ -60,6 +61,7 @@ Partial Public Class Program
         AdresBR = rs.Fields("Adres").Value
         rs.Close()
         cn.Close()
+        If Err.Number <> 0 Then MsgBox("Karta nie została wpisana do urządzenia", MsgBoxStyle.Critical, "Zalvanix") : Exit Sub
 
         If TypBR = "B1" Then
             ' Record numbers are 1-based and the device addresses are 0-based. For example,

@@ -14,7 +14,7 @@ Partial Public Class Program
         Dim Inicjalizacja_B() As Byte
         Dim I As Integer
 
-        For I = 0 To cboPort.Items.Count
+        For I = 0 To cboPort.Items.Count - 1
             cboPort.SelectedIndex = I
             SerialPort1.PortName = cboPort.Text
             SerialPort1.Open()

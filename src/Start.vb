@@ -107,7 +107,9 @@ Public Class Start
             KtoreNaziwsko = MsgBox("Program nie może odnaleźć pliku bazy danych" & vbCrLf & "Czy chcesz otworzyć nową bazę?", MsgBoxStyle.YesNo, "Zalvanix")
             If KtoreNaziwsko = vbYes Then
                 If RodzajBaz = "MDB" Then
+                    Err.Clear()
                     FileCopy(My.Computer.FileSystem.CurrentDirectory & "\Wz.mdb", "C:\Zalvanix\DS30\zalvanix.mdb")
+                    If Err.Number <> 0 Then MsgBox("Baza nie została utworzona", MsgBoxStyle.Critical, "Zalvanix") : End
                 End If
             Else
                 End
