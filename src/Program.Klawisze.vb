@@ -283,7 +283,7 @@ Zamknij_polaczenie:
         Autonumer = "99999"
     End Sub
 
-    Private Sub Klawisz_Wpisz_wykaz_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Klawisz_Wpisz_karty.Click
+    Private Sub Klawisz_Wpisz_karty_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Klawisz_Wpisz_karty.Click
         On Error Resume Next
 
         ' Another handler that sets Koniec to "tak" during DoEvents stops the run before the next
@@ -311,8 +311,8 @@ Zamknij_polaczenie:
         ' numbering ends the run, and later cards are not written.
         Autonumer = "1"
 
-        Dim Impuls_LED As String
-        Impuls_LED = "tak"
+        Dim Wpisano_poprawnie As String
+        Wpisano_poprawnie = "tak"
 
         Uprawnienia = "7F0024FF"
 
@@ -339,14 +339,14 @@ Zamknij_polaczenie:
             End If
             rs2.Close()
             ' A failed query would fall into the found branch above, so it ends the run as failed.
-            If Err.Number <> 0 Then Autonumer = "99999" : Impuls_LED = "nie"
+            If Err.Number <> 0 Then Autonumer = "99999" : Wpisano_poprawnie = "nie"
 
             If Autonumer <> "99999" Then
                 AdrLO = ((Autonumer - 1) Mod 256)   ' zaokr w doł
                 AdrHI = (Autonumer - 1) \ 256 ' zaokr w doł
                 If TransmBR = "USB" Then Wpisz_na_adresie_USB()
                 ' The controller answers with the card and permissions it stored.
-                If Od4A + Od5A + Od6A + Od7A <> Karta Or Od8A + Od9A + Od10A + Od11A <> Uprawnienia Then Impuls_LED = "nie"
+                If Od4A + Od5A + Od6A + Od7A <> Karta Or Od8A + Od9A + Od10A + Od11A <> Uprawnienia Then Wpisano_poprawnie = "nie"
                 Autonumer = Autonumer + 1
             Else
                 Exit Do
@@ -355,7 +355,7 @@ Zamknij_polaczenie:
 
         conn.Close()
 
-        If Impuls_LED = "nie" Then
+        If Wpisano_poprawnie = "nie" Then
             MsgBox("Błąd wpisywania - proszę sprawdzić czy urządzenie jest podłączone", MsgBoxStyle.Critical, "Zalvanix")
         Else
             MsgBox("Karty zostały wpisane", MsgBoxStyle.Information, "Zalvanix")

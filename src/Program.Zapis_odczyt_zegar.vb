@@ -59,8 +59,8 @@ Partial Public Class Program
             ' "FFFFFFFF" skips the uniqueness check, so any number of staff can hold it.
             Dim conn As Connection
             Dim rst As Recordset
-            Dim recordsource, pole_edycja As String
-            pole_edycja = "nie"
+            Dim recordsource, Posiadacz_karty As String
+            Posiadacz_karty = "nie"
             ' The number is 8 hex digits at this point and contains no wildcard characters, so
             ' LIKE matches only that exact number.
             recordsource = "SELECT * FROM zaloga WHERE [NumKarty] LIKE '" & Replace(edycjaKarta.Text, "'", "''") & "'"
@@ -73,16 +73,16 @@ Partial Public Class Program
                 ' A match on the row being edited is not a conflict, so saving a row with its own
                 ' number passes. Only the first matching row is checked.
                 If rst.Fields("Lp").Value <> Autonumer Then
-                    pole_edycja = rst.Fields("Nazwisko").Value
+                    Posiadacz_karty = rst.Fields("Nazwisko").Value
                 End If
             End If
             rst.Close()
             conn.Close()
-            If pole_edycja = "nie" Then
+            If Posiadacz_karty = "nie" Then
 
             Else
 
-                MsgBox("W wykazie jest już karta o takim numerze, posiada ją " & pole_edycja & "", 16, "Zalvanix")
+                MsgBox("W wykazie jest już karta o takim numerze, posiada ją " & Posiadacz_karty & "", 16, "Zalvanix")
                 Exit Sub
             End If
 

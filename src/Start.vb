@@ -103,9 +103,9 @@ Public Class Start
         If Przejscie = ADODB.ObjectStateEnum.adStateClosed Then
             MsgBox("Brak dostępu do bazy danych", MsgBoxStyle.Critical, "Zalvanix")
             cn.Close()
-            Dim KtoreNaziwsko As Integer
-            KtoreNaziwsko = MsgBox("Program nie może odnaleźć pliku bazy danych" & vbCrLf & "Czy chcesz otworzyć nową bazę?", MsgBoxStyle.YesNo, "Zalvanix")
-            If KtoreNaziwsko = vbYes Then
+            Dim Odp As Integer
+            Odp = MsgBox("Program nie może odnaleźć pliku bazy danych" & vbCrLf & "Czy chcesz otworzyć nową bazę?", MsgBoxStyle.YesNo, "Zalvanix")
+            If Odp = vbYes Then
                 If RodzajBaz = "MDB" Then
                     Err.Clear()
                     FileCopy(My.Computer.FileSystem.CurrentDirectory & "\Wz.mdb", "C:\Zalvanix\DS30\zalvanix.mdb")
