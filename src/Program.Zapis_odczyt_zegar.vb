@@ -40,7 +40,7 @@ Partial Public Class Program
                             If A > 1 Then Karta = Mid(Karta, 1, A - 1) & "F" & Mid(Karta, A + 1, 8 - A) Else Karta = "F" & Mid(Karta, A + 1, 8 - A)
 
                         Case Else
-                            MsgBox("Dopuszczalne znaki 0,1,2,3,4,5,6,7,8,9,A,B,C,D,E,F", 16, "Zalvanix")
+                            MsgBox("Dopuszczalne znaki 0,1,2,3,4,5,6,7,8,9,A,B,C,D,E,F", MsgBoxStyle.Critical, "Zalvanix")
                             Exit Sub
                     End Select
 
@@ -82,7 +82,7 @@ Partial Public Class Program
 
             Else
 
-                MsgBox("W wykazie jest już karta o takim numerze, posiada ją " & Posiadacz_karty & "", 16, "Zalvanix")
+                MsgBox("W wykazie jest już karta o takim numerze, posiada ją " & Posiadacz_karty, MsgBoxStyle.Critical, "Zalvanix")
                 Exit Sub
             End If
 
@@ -144,7 +144,7 @@ Partial Public Class Program
         TabelaZa.Enabled = True
         Fr_klawisze.Enabled = True
         '-----------------------------------------------------
-        If Len(Typ_Urzadzenia.Text) < 10 Then MsgBox("Urządzenie nie jest połączone z komputerem", 64, "Zalvanix") : GoTo UST
+        If Len(Typ_Urzadzenia.Text) < 10 Then MsgBox("Urządzenie nie jest połączone z komputerem", MsgBoxStyle.Information, "Zalvanix") : GoTo UST
         Wpisz_karte_do_urzadzenia()
 UST:
         ' The form and grid are refreshed whether or not the device write ran.
