@@ -40,7 +40,7 @@ Partial Public Class Program
                 ' Each byte is padded to two uppercase hex digits, so the reply becomes a
                 ' 16-character string, e.g. byte 1 gives "01" and byte 0 gives "00". It must match
                 ' exactly for the port to count as a reader.
-                If Dec_Hex(CStr(Od1)) & Dec_Hex(CStr(Od2)) & Dec_Hex(CStr(Od3)) & Dec_Hex(CStr(Od4)) & Dec_Hex(CStr(Od5)) & Dec_Hex(CStr(Od6)) & Dec_Hex(CStr(Od7)) & Dec_Hex(CStr(Od8)) = "EA00010203040000" Then
+                If Dec_Hex(Od1) & Dec_Hex(Od2) & Dec_Hex(Od3) & Dec_Hex(Od4) & Dec_Hex(Od5) & Dec_Hex(Od6) & Dec_Hex(Od7) & Dec_Hex(Od8) = "EA00010203040000" Then
                     ' The port is closed before returning so the read routines can open it again
                     ' later.
                     SerialPort1.Close()
@@ -94,7 +94,7 @@ Partial Public Class Program
         SerialPort1.Close()
         ' The card number is bytes three to six of the reply as eight hex digits, e.g. 18, 52, 86,
         ' 120 gives "12345678".
-        MsgBox(Dec_Hex(CStr(Od3)) & Dec_Hex(CStr(Od4)) & Dec_Hex(CStr(Od5)) & Dec_Hex(CStr(Od6)))
+        MsgBox(Dec_Hex(Od3) & Dec_Hex(Od4) & Dec_Hex(Od5) & Dec_Hex(Od6))
     End Sub
 
 
@@ -147,7 +147,7 @@ Partial Public Class Program
 
         SerialPort1.Close()
         ' The number is stored in KartaX instead of being shown.
-        KartaX = Dec_Hex(CStr(Od3)) & Dec_Hex(CStr(Od4)) & Dec_Hex(CStr(Od5)) & Dec_Hex(CStr(Od6))
+        KartaX = Dec_Hex(Od3) & Dec_Hex(Od4) & Dec_Hex(Od5) & Dec_Hex(Od6)
     End Sub
 
 End Class

@@ -202,12 +202,12 @@ Partial Public Class Program
         If Today.Month < 10 Then
             DataDzisiejsza = DataDzisiejsza & "0" & Today.Month
         Else
-            DataDzisiejsza = DataDzisiejsza & "" & Today.Month
+            DataDzisiejsza = DataDzisiejsza & Today.Month
         End If
         If Today.Day < 10 Then
             DataDzisiejsza = DataDzisiejsza & "0" & Today.Day
         Else
-            DataDzisiejsza = DataDzisiejsza & "" & Today.Day
+            DataDzisiejsza = DataDzisiejsza & Today.Day
         End If
 
 

@@ -17,11 +17,9 @@ Partial Public Class Program
 
         'Zmienne programu
         Dim wysylanie As Byte()
-        Dim test, Odczytanych1, i As Int16
+        Dim Odczytanych1 As Int16
         '------------------------------------------------------------------------------------
         Odczytanych1 = 0
-        i = 0
-        test = 10
         Tasma.Maximum = 3
         Tasma.Value = 1
         S1 = 235
@@ -194,7 +192,7 @@ Partial Public Class Program
         Refresh()
 
         'Rok
-        Rok_zegara = CStr(CInt(Mid(Today, 3, 1)) * 16 + CInt(Mid(Today, 4, 1)))
+        Rok_zegara = CInt(Mid(Today, 3, 1)) * 16 + CInt(Mid(Today, 4, 1))
         Rok = Mid(Today, 1, 4)
 
         'Miesiac
@@ -220,7 +218,7 @@ Partial Public Class Program
         End If
 
         'Dzien
-        Dzien_zegara = CStr(CInt(Mid(Today, 9, 1)) * 16 + CInt(Mid(Today, 10, 1)))
+        Dzien_zegara = CInt(Mid(Today, 9, 1)) * 16 + CInt(Mid(Today, 10, 1))
         Dzien = Mid(Today, 9, 2)
 
         'Godziny

@@ -105,7 +105,7 @@ Module Zmienne
                     End If
                 End If
             End If
-            Sum = CShort(Ch2)
+            Sum = Ch2
 
         ElseIf Len(Znak) = 0 Then
             Sum = 0
