@@ -293,24 +293,7 @@ Partial Public Class Program
         Dim Licznik1 As Short
         Dim Bit As String
 
-        Dim TOP(15) As String
-        TOP(0) = Od1A
-        TOP(1) = Od2A
-        TOP(2) = Od3A
-        TOP(3) = Od4A
-        TOP(4) = Od5A
-        TOP(5) = Od6A
-        TOP(6) = Od7A
-        TOP(7) = Od8A
-        TOP(8) = Od9A
-        TOP(9) = Od10A
-        TOP(10) = Od11A
-        TOP(11) = Od12A
-        TOP(12) = Od13A
-        TOP(13) = Od14A
-        TOP(14) = Od15A
-        TOP(15) = Od16A
-        CRC_String = TOP(0) + TOP(1) + TOP(2) + TOP(3) + TOP(4) + TOP(5) + TOP(6) + TOP(7) + TOP(8) + TOP(9) + TOP(10) + TOP(11) + TOP(12) + TOP(13) + TOP(14) + TOP(15)
+        CRC_String = Od1A + Od2A + Od3A + Od4A + Od5A + Od6A + Od7A + Od8A + Od9A + Od10A + Od11A + Od12A + Od13A + Od14A + Od15A + Od16A
         ' ------------------------------------- warunki początkowe
         CRC_H = 255
         CRC_L = 255
@@ -437,24 +420,7 @@ Partial Public Class Program
 
         ' Nowe liczenie CRC:
 
-        Dim TOP(15) As String
-        TOP(0) = TOP1
-        TOP(1) = TOP2
-        TOP(2) = TOP3
-        TOP(3) = TOP4
-        TOP(4) = TOP5
-        TOP(5) = TOP6
-        TOP(6) = TOP7
-        TOP(7) = TOP8
-        TOP(8) = TOP9
-        TOP(9) = TOP10
-        TOP(10) = TOP11
-        TOP(11) = TOP12
-        TOP(12) = TOP13
-        TOP(13) = TOP14
-        TOP(14) = TOP15
-        TOP(15) = TOP16
-        CRC_String = TOP(0) + TOP(1) + TOP(2) + TOP(3) + TOP(4) + TOP(5) + TOP(6) + TOP(7) + TOP(8) + TOP(9) + TOP(10) + TOP(11) + TOP(12) + TOP(13) + TOP(14) + TOP(15)
+        CRC_String = TOP1 + TOP2 + TOP3 + TOP4 + TOP5 + TOP6 + TOP7 + TOP8 + TOP9 + TOP10 + TOP11 + TOP12 + TOP13 + TOP14 + TOP15 + TOP16
         ' ------------------------------------- warunki początkowe
         CRC_H = 255
         CRC_L = 255
