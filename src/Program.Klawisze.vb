@@ -1,5 +1,3 @@
-Imports ADODB
-Imports System.Exception
 Partial Public Class Program
     Inherits System.Windows.Forms.Form
 

@@ -1,4 +1,3 @@
-Imports System.IO.Ports
 Imports ADODB
 Partial Public Class Program
     Inherits System.Windows.Forms.Form

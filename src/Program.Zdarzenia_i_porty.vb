@@ -1,9 +1,4 @@
-Imports ADODB
-Imports System.Security.Cryptography
-Imports System.Text
-Imports System.Runtime.InteropServices
 Imports System.IO.Ports
-Imports System.Runtime.InteropServices.Marshal
 
 Partial Public Class Program
     Inherits System.Windows.Forms.Form

@@ -1,5 +1,4 @@
 Imports System.Threading
-Imports System.IO.Ports
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class Program

@@ -1,9 +1,4 @@
-Imports System.IO
 Imports System.Threading
-Imports System.Data.SqlClient
-Imports System.Drawing.Printing
-Imports System.Data.OleDb
-Imports System.IO.Ports
 Imports ADODB
 
 Public Class Start
