@@ -3,8 +3,6 @@ Imports System.IO.Ports
 Partial Public Class Program
     Inherits System.Windows.Forms.Form
 
-    ' Tworzenie zmiennych programu
-
     Private Sub Czytanie_linii_USB()
 
         On Error Resume Next

@@ -91,7 +91,6 @@ Public Class Start
         Autonumer = "99999"
 
         Dim cn As New ADODB.Connection
-        cn = New ADODB.Connection
         cn.Open(string_bazy)
         Dim Przejscie As Integer
         Przejscie = cn.State
