@@ -9,10 +9,6 @@ Partial Public Class Program
 
     Friend WithEvents Pionowa1 As System.Windows.Forms.Button
     Friend WithEvents Pionowa As System.Windows.Forms.Button
-    ''' <summary>
-    ''' DataReceived on this port and on SerialPort2 is raised on a thread-pool thread, so handlers
-    ''' must go through Invoke before touching any control.
-    ''' </summary>
     Friend WithEvents SerialPort1 As System.IO.Ports.SerialPort
     Friend WithEvents TimerPort As System.Windows.Forms.Timer
     Friend WithEvents cboPort As System.Windows.Forms.ComboBox
@@ -20,10 +16,6 @@ Partial Public Class Program
     Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
     Friend WithEvents Typ_Urzadzenia As System.Windows.Forms.TextBox
     Friend WithEvents Klawisz_Ustaw_czas As System.Windows.Forms.Button
-    ''' <summary>
-    ''' Windows Forms timers tick on the form's thread, so a tick handler never overlaps another UI
-    ''' event handler.
-    ''' </summary>
     Friend WithEvents Timer_kasowanie_kart As System.Windows.Forms.Timer
     Friend WithEvents TabelaZa As System.Windows.Forms.DataGridView
     Friend WithEvents PrintDocumentTabela As System.Drawing.Printing.PrintDocument
